@@ -420,6 +420,7 @@ NoActiveUsersForce:
     End Sub
 
     Private Sub UpdateFrm_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        If IsForceMode Then StartChildThread()
     End Sub
 
     Private Sub UpdateFrm_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
