@@ -261,9 +261,9 @@ Public Class RecoveryFrm
         End If
         ComboBox1.Items.Clear()
         Dim afilenames As List(Of String) = New List(Of String)
-        ' Only top-level files named installed_*.exe are listed, in the order the file system
-        ' returns them. That order becomes the list order used when picking the backup.
-        For Each sFile As String In Directory.GetFiles(Vars.MyInfo.MyUpdateStorePath, "installed_*.exe")
+        ' Only top-level files named installed_*.exe are listed, in name order. That order becomes
+        ' the list order used when picking the backup.
+        For Each sFile As String In Directory.GetFiles(Vars.MyInfo.MyUpdateStorePath, "installed_*.exe").OrderBy(Function(f) f, StringComparer.Ordinal)
             Dim sFullFileName = sFile
             ' This takes the first digits.digits match in the full path, so installed_3.2.exe
             ' gives 3.2 unless the folder path has such a match earlier.

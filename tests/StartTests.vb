@@ -1,0 +1,79 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>The program started as its users start it (mono ixtatec.exe under Xvfb), driven with xdotool.</summary>
+<Collection("stands")>
+Public Class StartTests
+
+    Private Shared Function StartProgram(ByVal withSettings As Boolean) As Process
+        Dim output As String = Path.Combine(Stands.RepoRoot, "src", "bin", "Debug", "net48")
+        Dim folder As String = Path.Combine(Stands.NewSite("3.3"), "app")
+        For Each source As String In Directory.GetFiles(output, "*", SearchOption.AllDirectories)
+            Dim target As String = Path.Combine(folder, source.Substring(output.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.Copy(source, target)
+        Next
+        If withSettings Then
+            File.WriteAllLines(Path.Combine(folder, "Updates.bb"), IntFunction.SettingNames.Select(Function(name) name & "=" & CStr(CallByName(Vars.MyInfo, name, CallType.Get))))
+        End If
+        Dim info As New ProcessStartInfo("mono", "ixtatec.exe") With {.WorkingDirectory = folder, .UseShellExecute = False}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(info)
+    End Function
+
+    Private Shared Function Run(ByVal tool As String, ByVal args As String) As String
+        Dim started As Process = Process.Start(New ProcessStartInfo(tool, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Run = started.StandardOutput.ReadToEnd()
+        started.WaitForExit()
+    End Function
+
+    ''' <summary>The ids of the windows whose name holds text; xwininfo reads names in any language.</summary>
+    Private Shared Function Windows(ByVal text As String) As String()
+        Return Run("xwininfo", "-root -tree").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Where(Function(line) line.Contains(text)).Select(Function(line) line.Trim().Split(" "c)(0)).ToArray()
+    End Function
+
+    ''' <summary>Waits for a window of that name that is not among the known ones (the windows that
+    ''' were there before the program started, such as the test host's own forms).</summary>
+    Private Shared Function WaitWindow(ByVal name As String, ByVal known As String()) As String
+        Dim until As Date = Now.AddSeconds(60)
+        Do
+            Dim found As String = Windows(" """ & name & """:").Except(known).FirstOrDefault()
+            If found IsNot Nothing Then Return found
+            Assert.True(Now < until, name)
+            Threading.Thread.Sleep(200)
+        Loop
+    End Function
+
+    <Fact>
+    Public Sub CancelInTheLanguageDialogEndsTheProgram()
+        Dim known As String() = Windows("0x")
+        Dim program As Process = StartProgram(False)
+        Try
+            Run("xdotool", "key --window " & WaitWindow("Update Center", known) & " Escape")
+            Assert.True(program.WaitForExit(30000))
+        Finally
+            If Not program.HasExited Then program.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ChosenLanguageShowsTheWelcomeWindowAndLeavingAsksFirst()
+        Dim known As String() = Windows("0x")
+        Dim program As Process = StartProgram(True)
+        Try
+            Dim dialog As String = WaitWindow("Update Center", known)
+            Run("xdotool", "key --window " & dialog & " Down")
+            Run("xdotool", "key --window " & dialog & " Return")
+            WaitWindow("Установка обновлений", known)
+            WaitWindow("Сборка: 1.0.0", known)
+            Threading.Thread.Sleep(2000)
+            Run("xdotool", "mousemove --window " & WaitWindow("Выход", known) & " 5 5 click 1")
+            Dim question As String = WaitWindow("Yes", known)
+            Assert.False(program.HasExited)
+            Run("xdotool", "mousemove --window " & question & " 5 5 click 1")
+            Assert.True(program.WaitForExit(30000))
+        Finally
+            If Not program.HasExited Then program.Kill()
+        End Try
+    End Sub
+End Class
