@@ -14,12 +14,15 @@ Public Class SettingsFrm
             TableLayoutPanel1.Controls.Add(New TextBox With {.Name = "txt" & name, .Dock = DockStyle.Fill, .UseSystemPasswordChar = name.EndsWith("Pass")})
         Next
         GlobalizationClass.LocalizeForm(Me)
-        AddHandler Me.FormClosing, AddressOf IntFunction.ClosingMethod
     End Sub
+
+    ''' <summary>Set while the window is left through Back or Save, which return to the welcome window.</summary>
+    Private leaving As Boolean
 
     ''' <summary>Fills the fields with the current values each time the window opens.</summary>
     Private Sub SettingsFrm_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
         If Me.Visible Then
+            leaving = False
             For Each name As String In IntFunction.SettingNames
                 TableLayoutPanel1.Controls("txt" & name).Text = CallByName(Vars.MyInfo, name, CallType.Get)
             Next
@@ -47,9 +50,18 @@ Public Class SettingsFrm
 
     ''' <summary>Opened modally on the first start, the welcome window shows itself again.</summary>
     Private Sub GoBack()
-        Dim wasModal As Boolean = Me.Modal
-        Me.Hide()
-        If Not wasModal Then WelcomeFrm.Show()
+        leaving = True
+        If Me.Modal Then
+            Me.DialogResult = DialogResult.OK
+        Else
+            Me.Hide()
+            WelcomeFrm.Show()
+        End If
+    End Sub
+
+    ''' <summary>Any closing other than leaving asks whether to leave the program.</summary>
+    Private Sub SettingsFrm_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+        If Not leaving Then IntFunction.ClosingMethod(sender, e)
     End Sub
 
     Private Sub BtnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnExit.Click

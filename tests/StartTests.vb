@@ -45,6 +45,11 @@ Public Class StartTests
     End Function
 
     <Fact>
+    Public Sub StringResourcesOfEveryOfferedLanguageLoad()
+        Assert.Empty(CheckUpdateFrm.CheckResources())
+    End Sub
+
+    <Fact>
     Public Sub CancelInTheLanguageDialogEndsTheProgram()
         Dim known As String() = Windows("0x")
         Dim program As Process = StartProgram(False)
