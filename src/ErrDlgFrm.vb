@@ -22,8 +22,8 @@ Public Class ErrDlgFrm 'Диалоговое окно с выявленными 
             For Each SomeDump As String In MyInfo.GetErrDump()
                 .Attachments.Add(New System.Net.Mail.Attachment(SomeDump))
             Next
-            Dim MyWorkLogName As String = Frm.Invoke(Frm.WorkLogPrepare)
-            .Attachments.Add(New System.Net.Mail.Attachment(MyWorkLogName))
+            Dim MyWorkLogName As String = If(Frm IsNot Nothing, Frm.Invoke(Frm.WorkLogPrepare), If(Frm2 IsNot Nothing, Frm2.Invoke(Frm2.WorkLogPrepare), Nothing))
+            If MyWorkLogName IsNot Nothing Then .Attachments.Add(New System.Net.Mail.Attachment(MyWorkLogName))
             .IsBodyHtml = True
             .Priority = System.Net.Mail.MailPriority.High
             .Body = "Данное сообщение подготовлено и отправлено центром управления обновлениями Update Center. Отвечать на него не надо." & ControlChars.NewLine & "Информация об возникших ошибках в процессе установки находятся во вложенных файлах."

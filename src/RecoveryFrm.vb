@@ -40,7 +40,7 @@ Public Class RecoveryFrm
     Private Function WorkLog() As String
         ' The log goes to %TEMP% under recovery_ followed by the year, month, day, hour, minute
         ' and second. A second run within the same second overwrites it.
-        Dim fn As String = Environment.GetEnvironmentVariable("TEMP", EnvironmentVariableTarget.Process) & "\" & Format(Now, "recovery_yyyyMMddHHmmss") & ".log"
+        Dim fn As String = Environment.GetEnvironmentVariable("TEMP", EnvironmentVariableTarget.Process) & "\recovery_" & Format(Now, "yyyyMMddHHmmss") & ".log"
         Try
             Using file As FileStream = New FileStream(fn, FileMode.Create, FileAccess.Write)
                 ' Code page 1251 is Windows Cyrillic.

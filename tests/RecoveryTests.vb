@@ -33,6 +33,7 @@ Public Class RecoveryTests
             frm.btnStartRecovery.PerformClick()
             Stands.PumpUntil(Function() frm.btnStartRecovery.Enabled)
             Assert.EndsWith(GlobalizationClass.GetResourceValue("withoutErrorsText"), frm.TreeView1.Nodes(1).Text)
+            Assert.StartsWith("recovery_", Path.GetFileName(CStr(frm.Invoke(frm.WorkLogPrepare))))
         End Using
         SqlConnection.ClearAllPools()
         Assert.Equal("3.2", Stands.Sql("select v from t_Version"))
