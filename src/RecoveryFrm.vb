@@ -373,8 +373,7 @@ Public Class RecoveryFrm
         End If
 
         Try
-            Dim sqlConnectString As String = "Data Source={0};Initial Catalog={3};Persist Security Info=True;User ID={1};Password={2}"
-            Dim cnString As String = String.Format(sqlConnectString, Vars.MyInfo.MyInstance, Vars.MyInfo.MySQLUser, Vars.MyInfo.MySQLPass, Vars.MyInfo.OperativeDB)
+            Dim cnString As String = IntFunction.ConnectionString()
             Using sqlConnection1 As New SqlConnection(cnString)
 
                 sqlConnection1.Open()
