@@ -37,7 +37,7 @@ Public Class RecoveryTests
         End Using
         SqlConnection.ClearAllPools()
         Assert.Equal("3.2", Stands.Sql("select v from t_Version"))
-        Assert.Equal("3.2", Stands.VersionOf(Path.Combine(Vars.MyInfo.MyInstallPath, "edocs.exe")))
+        Assert.Equal("3.2", IntFunction.getAssemblyInfo())
         Assert.False(File.Exists(Path.Combine(Vars.MyInfo.MyInstallPath, "edocs.bak")))
         Assert.False(File.Exists(Path.Combine(Vars.MyInfo.MyInstallPath, "01_update.sql")))
         Assert.False(Directory.Exists(Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "installed_3.2")))
@@ -54,6 +54,6 @@ Public Class RecoveryTests
             Assert.Contains(frm.TreeView1.Nodes(1).Nodes.Cast(Of TreeNode)(), Function(n) n.Text.EndsWith(missing))
         End Using
         Assert.Equal("3.4", Stands.Sql("select v from t_Version"))
-        Assert.Equal("3.4", Stands.VersionOf(Path.Combine(Vars.MyInfo.MyInstallPath, "edocs.exe")))
+        Assert.Equal("3.4", IntFunction.getAssemblyInfo())
     End Sub
 End Class

@@ -104,11 +104,6 @@ Public Class Stands
         Return output
     End Function
 
-    Public Shared Function VersionOf(ByVal exePath As String) As String
-        Dim info As FileVersionInfo = FileVersionInfo.GetVersionInfo(exePath)
-        Return info.FileMajorPart & "." & info.FileMinorPart
-    End Function
-
     ''' <summary>Runs the message loop of this thread until condition holds (the workers reach the
     ''' forms through Invoke).</summary>
     Public Shared Sub PumpUntil(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 60)

@@ -7,7 +7,7 @@ Imports Xunit
 Public Class UpdateTests
 
     Private Shared Sub AssertInstalled(ByVal version As String)
-        Assert.Equal(version, Stands.VersionOf(Path.Combine(Vars.MyInfo.MyInstallPath, "edocs.exe")))
+        Assert.Equal(version, IntFunction.getAssemblyInfo())
         Assert.Equal(version, Vars.MyInfo.MySoftwareVersion)
         SqlConnection.ClearAllPools()
         Assert.Equal("script " & version, Stands.Sql("select v from t_Version"))
@@ -21,7 +21,7 @@ Public Class UpdateTests
     Private Shared Sub AssertFailedWithEdocsInPlace(ByVal jobNode As TreeNode)
         Assert.EndsWith(GlobalizationClass.GetResourceValue("withErrorsText"), jobNode.Text)
         Assert.True(Stands.CloseErrorDialog())
-        Assert.Equal("3.3", Stands.VersionOf(Path.Combine(Vars.MyInfo.MyInstallPath, "edocs.exe")))
+        Assert.Equal("3.3", IntFunction.getAssemblyInfo())
         Assert.False(File.Exists(Path.Combine(Vars.MyInfo.MyInstallPath, "edocs.locked")))
     End Sub
 
