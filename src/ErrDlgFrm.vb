@@ -13,7 +13,8 @@ Public Class ErrDlgFrm 'Диалоговое окно с выявленными 
     Public Shared Function SendEMail() As Integer 'Функция отправки сообщений об ошибках
         Dim Res As Integer = 0
         Dim mail As New System.Net.Mail.SmtpClient("mail.vendor.example")
-        mail.Credentials = New System.Net.NetworkCredential("installer@vendor.example", "<SMTP_PASSWORD>")
+        mail.EnableSsl = True
+        mail.Credentials = New System.Net.NetworkCredential("installer@vendor.example", System.Configuration.ConfigurationManager.AppSettings("SmtpPassword"))
         Dim MSG = New System.Net.Mail.MailMessage
         With MSG
             .From = New System.Net.Mail.MailAddress("installer@vendor.example", "Update Center")
@@ -35,6 +36,9 @@ Public Class ErrDlgFrm 'Диалоговое окно с выявленными 
             IntFunction.WriteDump(ex, True)
             MessageBox.Show(String.Format(GlobalizationClass.GetResourceValue("message8Text"), ex.Message), GlobalizationClass.GetResourceValue("frmHeaderText"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Res += 1
+        Finally
+            MSG.Dispose()
+            mail.Dispose()
         End Try
         Return Res
     End Function

@@ -71,9 +71,8 @@ Friend Class GlobalizationClass
                             c.Text = resName
                         End If
                         If Not String.IsNullOrEmpty(tTip) Then
-                            Using toolTip As New ToolTip
-                                toolTip.SetToolTip(c, tTip)
-                            End Using
+                            Dim toolTip As New ToolTip
+                            toolTip.SetToolTip(c, tTip)
                         End If
                         If c.Controls.Count > 0 Then 'recursion
                             LocalizeForm(c)

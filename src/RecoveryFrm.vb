@@ -47,9 +47,7 @@ Public Class RecoveryFrm
                 Using fsw As StreamWriter = New StreamWriter(file, Encoding.GetEncoding(1251))
                     Dim HeaderText As String = GlobalizationClass.GetResourceValue("LogHeaderText")
                     Dim AppVersion As FileVersionInfo, AssemblyVersion As FileVersionInfo
-                    ' A relative name is resolved against the current working directory, not the
-                    ' program folder.
-                    AssemblyVersion = FileVersionInfo.GetVersionInfo("ixtatec.exe")
+                    AssemblyVersion = FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
                     AppVersion = FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
                     Dim InfoText As String = String.Format(GlobalizationClass.GetResourceValue("LogFileText"), My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName, AssemblyVersion.ProductVersion)
                     fsw.Write(HeaderText & vbCrLf & vbCrLf & InfoText & vbCrLf & vbCrLf)
@@ -245,6 +243,8 @@ Public Class RecoveryFrm
         ComboBox1.Enabled = True
 
         bMode = False
+        ' Removed first, so a window opened again asks the closing question once.
+        RemoveHandler Me.FormClosing, AddressOf IntFunction.ClosingMethod
         AddHandler Me.FormClosing, AddressOf IntFunction.ClosingMethod
 
         Dim Started As TreeNode
@@ -261,15 +261,17 @@ Public Class RecoveryFrm
         End If
         ComboBox1.Items.Clear()
         Dim afilenames As List(Of String) = New List(Of String)
-        ' Only top-level files named installed_*.exe are listed, in name order. That order becomes
-        ' the list order used when picking the backup.
-        For Each sFile As String In Directory.GetFiles(Vars.MyInfo.MyUpdateStorePath, "installed_*.exe").OrderBy(Function(f) f, StringComparer.Ordinal)
+        ' Only top-level files named installed_*.exe are listed, in version order (3.9 before 3.10).
+        ' That order becomes the list order used when picking the backup.
+        Dim currentVersion As Version = Nothing
+        Version.TryParse(Vars.MyInfo.MySoftwareVersion, currentVersion)
+        For Each sFile As String In Directory.GetFiles(Vars.MyInfo.MyUpdateStorePath, "installed_*.exe").OrderBy(Function(f) New Version(Regex.Match(f, "\d+\.\d+").Value))
             Dim sFullFileName = sFile
             ' This takes the first digits.digits match in the full path, so installed_3.2.exe
             ' gives 3.2 unless the folder path has such a match earlier.
             Dim sVersion = Regex.Match(sFile, "\d+\.\d+").Value
-            ' Only versions that the running version compares greater than are offered.
-            If Vars.MyInfo.MySoftwareVersion.CompareTo(sVersion) = 1 Then
+            ' Only versions lower than the installed one are offered, compared as numbers.
+            If currentVersion > New Version(sVersion) Then
                 afilenames.Add(sVersion)
                 ComboBox1.Items.Add(Trim(sVersion))
             End If
@@ -436,9 +438,11 @@ Public Class RecoveryFrm
                     Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action31Text"), "", "")
                 Catch ex As System.Exception
                     Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action32Text"), ex.Message.Replace(vbCrLf, "")), String.Format(GlobalizationClass.GetResourceValue("action32Text"), ex.Message.Replace(vbCrLf, "")), "")
+                    IntFunction.WriteDump(ex, True)
+                    ErrDlgFrm.ShowDialog()
                     Vars.Frm2.Invoke(Vars.Frm2.ChangeStateDelegate, True)
-                    ' Like every Exit Sub inside the outer Try, this still runs the outer Finally,
-                    ' which decides between deleting and restoring edocs.bak by the error count.
+                    ' The error dialog ends the program (Send and Exit call End). Like every Exit Sub
+                    ' inside the outer Try, this one would still run the outer Finally.
                     Exit Sub
                 End Try
 
@@ -510,8 +514,8 @@ Public Class RecoveryFrm
             Dim filename As String = ""
             Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action40Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
             ' An IOException lets the user retry, which starts the copy again from the first file.
-            ' Cancelling restores edocs.exe and returns. Any other error ends the copy loop and
-            ' moves on to cleanup.
+            ' Cancelling restores edocs.exe and opens the error dialog. Any other error ends the copy
+            ' loop and moves on to cleanup.
             Do While True
                 Try
                     Dim dir As New IO.DirectoryInfo(TempFolder)
@@ -532,11 +536,13 @@ Public Class RecoveryFrm
                 Catch ex As IOException
                     ' filename still holds the last file that was started, which is the one that
                     ' failed.
-                    If MessageBox.Show(String.Format(GlobalizationClass.GetResourceValue("Exception2MessageText"), filename, ex.Message.Replace("vbcrlf", "")), GlobalizationClass.GetResourceValue("frmHeaderText"), MessageBoxButtons.RetryCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Retry Then
+                    If MessageBox.Show(String.Format(GlobalizationClass.GetResourceValue("Exception2MessageText"), filename, ex.Message.Replace(vbCrLf, "")), GlobalizationClass.GetResourceValue("frmHeaderText"), MessageBoxButtons.RetryCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Retry Then
                         Continue Do
                     Else
                         Vars.Frm2.Invoke(Vars.Frm2.UpdateTextDelegate, addimg, GlobalizationClass.GetResourceValue("action43Text"))
                         IO.File.Move(Vars.MyInfo.MyInstallPath & "\edocs.bak", Vars.MyInfo.MyInstallPath & "\edocs.exe")
+                        IntFunction.WriteDump(ex, True)
+                        ErrDlgFrm.ShowDialog()
                         Exit Sub
                     End If
                 Catch ex2 As Exception

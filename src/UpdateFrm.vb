@@ -30,7 +30,7 @@ Public Class UpdateFrm
                 Using sw As New StreamWriter(fs, System.Text.Encoding.GetEncoding(1251))
                     Dim logheaderText As String = GlobalizationClass.GetResourceValue("LogHeader2Text")
                     Dim infoVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
-                    Dim bodylogText As String = String.Format(GlobalizationClass.GetResourceValue("LogFileText"), My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName, My.Application.Info.Version.Build & "." & My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & infoVersion.FilePrivatePart)
+                    Dim bodylogText As String = String.Format(GlobalizationClass.GetResourceValue("LogFileText"), My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName, My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Build & "." & infoVersion.FilePrivatePart)
                     sw.Write(logheaderText & vbNewLine & vbNewLine & bodylogText & vbNewLine & vbNewLine)
                     For Each myNode As TreeNode In TreeView1.Nodes
                         sw.WriteLine(myNode.Text & vbNewLine & myNode.Tag)
@@ -110,9 +110,9 @@ Public Class UpdateFrm
         parentId.Nodes.Add(NewNode)
         parentId.Expand()
         NewNode.EnsureVisible()
-        ' Each call adds another subscription, so one double-click runs NodeClickHandler once per
-        ' node added so far; the lastOpenedTag check makes only the first of those runs open the
-        ' page.
+        ' The subscription is removed before it is added, so one double-click runs NodeClickHandler
+        ' once however many nodes were added.
+        RemoveHandler TreeView1.NodeMouseDoubleClick, AddressOf NodeClickHandler
         AddHandler TreeView1.NodeMouseDoubleClick, AddressOf NodeClickHandler
         Return NewNode
     End Function
@@ -326,9 +326,8 @@ NoActiveUsersForce:
     ''' header.
     ''' </summary>
     Private Sub WriteWorkLog()
-        ' A relative name resolves against the current directory, whereas WorkLog reads the file
-        ' from the application directory.
-        Dim infoVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo("ixtatec.exe")
+        ' The version is read from the application directory, as WorkLog does.
+        Dim infoVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
         Using sfd As New SaveFileDialog
             With sfd
                 .AddExtension = True

@@ -5,7 +5,7 @@ Public Class WelcomeFrm
 
     Private Sub WelcomeFrm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Проверим версию сборки
-        Dim fvLogger As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo("ixtatec.exe")
+        Dim fvLogger As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
         Dim tempObj, arg
         lblVersion.Text &= fvLogger.ProductVersion
         'Проверяем права пользователя

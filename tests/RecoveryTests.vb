@@ -56,4 +56,17 @@ Public Class RecoveryTests
         Assert.Equal("3.4", Stands.Sql("select v from t_Version"))
         Assert.Equal("3.4", IntFunction.getAssemblyInfo())
     End Sub
+
+    <Fact>
+    Public Sub VersionsBelowTheInstalledOneAreOfferedInNumberOrder()
+        Stands.NewSite("3.11")
+        For Each version As String In {"3.10", "3.9", "3.12"}
+            File.WriteAllText(Path.Combine(Vars.MyInfo.MyUpdateStorePath, "installed_" & version & ".exe"), version)
+        Next
+        Using frm As New RecoveryFrm
+            frm.Show()
+            frm.PrepareForRecovery()
+            Assert.Equal({"3.9", "3.10"}, frm.ComboBox1.Items.Cast(Of String)())
+        End Using
+    End Sub
 End Class
