@@ -122,10 +122,10 @@ Public Class StartTests
             WaitWindow("Установка обновлений", known)
             WaitWindow("Сборка: 1.0.0", known)
             Threading.Thread.Sleep(2000)
-            Run("xdotool", "mousemove --window " & WaitWindow("Выход", known) & " 5 5 click 1")
+            Click(WaitWindow("Выход", known))
             Dim question As String = WaitWindow("Yes", known)
             Assert.False(program.HasExited)
-            Run("xdotool", "mousemove --window " & question & " 5 5 click 1")
+            Click(question)
             Assert.True(program.WaitForExit(30000))
         Finally
             If Not program.HasExited Then program.Kill()
