@@ -1,6 +1,6 @@
 Option Explicit On
 Option Strict Off
-Imports UnRARNET
+Imports RARNET
 Imports System.IO
 
 Public Class UpdateFrm
