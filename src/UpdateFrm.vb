@@ -177,9 +177,9 @@ NoActiveUsers:
             AddRecNode(node, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action52Text"), "", "")
             AddRecNode(node, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action53Text"), "", "") 'пробуем авторизоваться на HTTP-сервере
             Dim phpresponse As String = IntFunction.HTTPAuth()
-            ' Sign-in counts as successful only when the response is longer than the update-server
-            ' URL literal; a response of that length or shorter takes the error branch.
-            If phpresponse.Length > "http://upsrv.example/close/update.php".Length Then
+            ' Sign-in counts as successful only when the response is longer than the update server's
+            ' address; a response of that length or shorter takes the error branch.
+            If phpresponse.Length > IntFunction.UpdateServerUrl.Length Then
                 AddRecNode(node, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action54Text"), "", "")
                 UpdateSubNodeText(node, GlobalizationClass.GetResourceValue("withoutErrorsText"))
             Else
@@ -272,7 +272,7 @@ NoActiveUsersForce:
                 Dim cout As New ProcessStartInfo()
                 ' The tag is appended to the server URL and started through the shell, which opens
                 ' it in the default handler for http links.
-                cout.FileName = "http://upsrv.example/close/update.php" & e.Node.Tag
+                cout.FileName = IntFunction.UpdateServerUrl & e.Node.Tag
                 lastOpenedTag = e.Node.Tag
                 Dim myProc As Process = System.Diagnostics.Process.Start(cout)
             Catch ex As Exception
