@@ -6,7 +6,6 @@ Imports System.Windows.Forms
 Friend Class GlobalizationClass
 
     Private Shared rm As ResourceManager
-    Private Shared asm As Assembly
 
     Private Shared Sub InitializeManager()
         If (rm Is Nothing) Then
@@ -23,11 +22,8 @@ Friend Class GlobalizationClass
     End Function
 
     Public Shared Function GetResourceValue(ByVal resourceName As String) As String 'Основная функция, вытаскивающая определенные поля из .restx файлов
-        Dim returnValue As String
         InitializeManager()
-        returnValue = rm.GetString(resourceName, Application.CurrentCulture)
-
-        Return returnValue
+        Return rm.GetString(resourceName, Application.CurrentCulture)
     End Function
 
     Public Shared Function GetCurrentCultureName() As String 'Получение имени текущей культуры

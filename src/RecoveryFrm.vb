@@ -266,7 +266,6 @@ Public Class RecoveryFrm
         Dim currentVersion As Version = Nothing
         Version.TryParse(Vars.MyInfo.MySoftwareVersion, currentVersion)
         For Each sFile As String In Directory.GetFiles(Vars.MyInfo.MyUpdateStorePath, "installed_*.exe").OrderBy(Function(f) New Version(Regex.Match(f, "\d+\.\d+").Value))
-            Dim sFullFileName = sFile
             ' This takes the first digits.digits match in the full path, so installed_3.2.exe
             ' gives 3.2 unless the folder path has such a match earlier.
             Dim sVersion = Regex.Match(sFile, "\d+\.\d+").Value
@@ -343,10 +342,6 @@ Public Class RecoveryFrm
 
     Public Shared Sub RecoveryMaster()
         Dim addimg As TreeNode = New TreeNode
-        Dim previosversion As String = IntFunction.getAssemblyInfo
-        If (String.Compare(previosversion, sValue) = 1) Then
-            previosversion = sTargetBackupVersion
-        End If
         ' iID is -1 when nothing is selected. The controls disabled on click are enabled again
         ' before returning.
         If iID = -1 Or Not Regex.Match(sValue, "\d+\.\d+").Success Then
@@ -375,8 +370,7 @@ Public Class RecoveryFrm
         End If
 
         Try
-            Dim cnString As String = IntFunction.ConnectionString()
-            Using sqlConnection1 As New SqlConnection(cnString)
+            Using sqlConnection1 As New SqlConnection(IntFunction.ConnectionString())
 
                 sqlConnection1.Open()
                 ' Doubling "]" keeps a database name that contains a bracket inside the quoted

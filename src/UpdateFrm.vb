@@ -10,7 +10,6 @@ Public Class UpdateFrm
     Private sExtractionPath As String = ""
     Private sTempPath As String = ""
     Private Shared InProgress As Boolean
-    Private Shared IsStopped As Boolean
     Private sUpdateName As String = ""
 #End Region
 
@@ -274,7 +273,7 @@ NoActiveUsersForce:
                 ' it in the default handler for http links.
                 cout.FileName = IntFunction.UpdateServerUrl & e.Node.Tag
                 lastOpenedTag = e.Node.Tag
-                Dim myProc As Process = System.Diagnostics.Process.Start(cout)
+                System.Diagnostics.Process.Start(cout)
             Catch ex As Exception
                 IntFunction.WriteDump(ex, True)
                 ' A failure hides this form and shows the error dialog instead.

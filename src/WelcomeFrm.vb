@@ -105,7 +105,7 @@ Public Class WelcomeFrm
                         .FileName = sender.tag
                     End With
 
-                    Dim launcherProcess As System.Diagnostics.Process = System.Diagnostics.Process.Start(processStartInfo)
+                    System.Diagnostics.Process.Start(processStartInfo)
                 Catch ex As Exception
                     IntFunction.WriteDump(ex, True)
                     Me.Hide()
