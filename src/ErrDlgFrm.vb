@@ -50,11 +50,11 @@ Public Class ErrDlgFrm 'Диалоговое окно с выявленными 
         End 'Закрываем приложение
     End Sub
 
-    Private Sub CheckUpFrm_Disposed(sender As Object, e As System.EventArgs) Handles Me.Disposed
+    Private Sub ErrDlgFrm_Disposed(sender As Object, e As System.EventArgs) Handles Me.Disposed
         RemoveHandler Me.FormClosing, AddressOf IntFunction.ClosingMethod
     End Sub
 
-    Private Sub CheckUpFrm_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub ErrDlgFrm_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Try
             For Each frml As Form In Application.OpenForms()
                 If frml.Name <> Me.Name Then

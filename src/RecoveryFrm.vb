@@ -260,7 +260,7 @@ Public Class RecoveryFrm
             Exit Sub
         End If
         ComboBox1.Items.Clear()
-        Dim afilenames As List(Of String) = New List(Of String)
+        Dim offeredVersions As List(Of String) = New List(Of String)
         ' Only top-level files named installed_*.exe are listed, in version order (3.9 before 3.10).
         ' That order becomes the list order used when picking the backup.
         Dim currentVersion As Version = Nothing
@@ -271,12 +271,12 @@ Public Class RecoveryFrm
             Dim sVersion = Regex.Match(sFile, "\d+\.\d+").Value
             ' Only versions lower than the installed one are offered, compared as numbers.
             If currentVersion > New Version(sVersion) Then
-                afilenames.Add(sVersion)
+                offeredVersions.Add(sVersion)
                 ComboBox1.Items.Add(Trim(sVersion))
             End If
         Next
-        AddRecNode(Started, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action7Text"), afilenames.Count), "", "")
-        If afilenames.Count > 0 Then
+        AddRecNode(Started, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action7Text"), offeredVersions.Count), "", "")
+        If offeredVersions.Count > 0 Then
             ComboBox1.SelectedIndex = 0
         End If
         AddRecNode(Started, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action8Text"), ComboBox1.Items.Count), "", "")
@@ -341,7 +341,7 @@ Public Class RecoveryFrm
     End Sub
 
     Public Shared Sub RecoveryMaster()
-        Dim addimg As TreeNode = New TreeNode
+        Dim recoveryNode As TreeNode = New TreeNode
         ' iID is -1 when nothing is selected. The controls disabled on click are enabled again
         ' before returning.
         If iID = -1 Or Not Regex.Match(sValue, "\d+\.\d+").Success Then
@@ -349,21 +349,21 @@ Public Class RecoveryFrm
             Vars.Frm2.Invoke(Vars.Frm2.ChangeStateDelegate, True)
             Exit Sub
         End If
-        addimg = Vars.Frm2.Invoke(Vars.Frm2.SubNodeDelegate, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action20Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
-        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action21Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
-        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action22Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+        recoveryNode = Vars.Frm2.Invoke(Vars.Frm2.SubNodeDelegate, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action20Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action21Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action22Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
 
         ' bMode is true only when the backup folder was missing and the user chose to continue,
         ' and then the backup file is not checked here.
         If bMode = True Then
-            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action23Text"), "", "")
+            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action23Text"), "", "")
         Else
             ' For a target version of 3.3 this is MyBackupPath\before_3.3.bak.
             Dim bkFilename = Vars.MyInfo.MyBackupPath & "\before_" & Regex.Match(sTargetBackupVersion, "\d+\.\d+").Value & ".bak"
             If File.Exists(bkFilename) Then
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action24Text"), bkFilename), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action24Text"), bkFilename), "", "")
             Else
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action25Text"), bkFilename), GlobalizationClass.GetResourceValue("action25TooltipText"), "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action25Text"), bkFilename), GlobalizationClass.GetResourceValue("action25TooltipText"), "")
                 Vars.Frm2.Invoke(Vars.Frm2.ChangeStateDelegate, True)
                 Exit Sub
             End If
@@ -375,19 +375,19 @@ Public Class RecoveryFrm
                 sqlConnection1.Open()
                 ' Doubling "]" keeps a database name that contains a bracket inside the quoted
                 ' identifier.
-                Using sqlCmd3 As New SqlCommand(String.Format("USE [{0}]", Vars.MyInfo.OperativeDB.Replace("]", "]]")), sqlConnection1)
-                    sqlCmd3.ExecuteNonQuery()
-                    sqlCmd3.Dispose()
+                Using useCommand As New SqlCommand(String.Format("USE [{0}]", Vars.MyInfo.OperativeDB.Replace("]", "]]")), sqlConnection1)
+                    useCommand.ExecuteNonQuery()
+                    useCommand.Dispose()
                 End Using
 
                 Dim userList As String
                 ' This repeats until no row in t_Users has f_LoginStatus 3. Retry queries again.
                 ' Cancel throws, which lands in the outer Catch and skips the restore.
                 Do
-                    Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action26Text"), "", "")
+                    Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action26Text"), "", "")
                     userList = ""
-                    Using sqlCmd11 As New SqlCommand("select f_Login from t_Users where f_LoginStatus=3", sqlConnection1)
-                        Using myReader As SqlDataReader = sqlCmd11.ExecuteReader()
+                    Using usersCommand As New SqlCommand("select f_Login from t_Users where f_LoginStatus=3", sqlConnection1)
+                        Using myReader As SqlDataReader = usersCommand.ExecuteReader()
                             Do While myReader.Read
                                 userList &= myReader(0) & "; "
                             Loop
@@ -395,7 +395,7 @@ Public Class RecoveryFrm
                         End Using
                     End Using
                     If userList.Length > 0 Then
-                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action27Text"), "", "")
+                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action27Text"), "", "")
 
                         ' This drops the trailing "; " left by the read loop, so "a; b; " becomes
                         ' "a; b".
@@ -420,8 +420,8 @@ Public Class RecoveryFrm
                     End If
                 Loop
 
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action29Text"), "", "")
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action30Text"), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action29Text"), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action30Text"), "", "")
 
                 Try
                     ' edocs.exe is kept as edocs.bak until the end. The outer Finally deletes the
@@ -429,9 +429,9 @@ Public Class RecoveryFrm
                     ' the file copy also moves it back.
                     IO.File.Copy(Vars.MyInfo.MyInstallPath & "\edocs.exe", Vars.MyInfo.MyInstallPath & "\edocs.bak", True)
                     IO.File.Delete(Vars.MyInfo.MyInstallPath & "\edocs.exe")
-                    Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action31Text"), "", "")
+                    Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action31Text"), "", "")
                 Catch ex As System.Exception
-                    Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action32Text"), ex.Message.Replace(vbCrLf, "")), String.Format(GlobalizationClass.GetResourceValue("action32Text"), ex.Message.Replace(vbCrLf, "")), "")
+                    Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action32Text"), ex.Message.Replace(vbCrLf, "")), String.Format(GlobalizationClass.GetResourceValue("action32Text"), ex.Message.Replace(vbCrLf, "")), "")
                     IntFunction.WriteDump(ex, True)
                     ErrDlgFrm.ShowDialog()
                     Vars.Frm2.Invoke(Vars.Frm2.ChangeStateDelegate, True)
@@ -440,7 +440,7 @@ Public Class RecoveryFrm
                     Exit Sub
                 End Try
 
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action33Text"), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action33Text"), "", "")
                 Dim bkfilepath As String = Vars.MyInfo.MyBackupPath & "\before_" & Regex.Match(sTargetBackupVersion, "\d+\.\d+").Value & ".bak"
 
                 ' USE master moves the connection off the database being restored, since SQL
@@ -449,19 +449,19 @@ Public Class RecoveryFrm
                 ' file, and STATS = 10 reports progress every ten percent. Brackets and quotes are
                 ' doubled so both names stay literal.
                 Dim bkQueryString As String = String.Format("USE master RESTORE DATABASE [{0}] FROM  DISK = N'{1}' WITH  FILE = 1,  KEEP_REPLICATION,  NOUNLOAD,  REPLACE,  STATS = 10", Vars.MyInfo.OperativeDB.Replace("]", "]]"), bkfilepath.Replace("'", "''"))
-                Using sqlCmd6 As New SqlCommand(bkQueryString, sqlConnection1)
+                Using restoreCommand As New SqlCommand(bkQueryString, sqlConnection1)
                     Try
                         ' A restore can run long, and 1800 seconds gives the command thirty
                         ' minutes before it times out.
-                        sqlCmd6.CommandTimeout = 1800
-                        sqlCmd6.Prepare()
-                        sqlCmd6.ExecuteNonQuery()
-                        sqlCmd6.Dispose()
-                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action34Text"), "", "")
-                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action35Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+                        restoreCommand.CommandTimeout = 1800
+                        restoreCommand.Prepare()
+                        restoreCommand.ExecuteNonQuery()
+                        restoreCommand.Dispose()
+                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action34Text"), "", "")
+                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action35Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
                     Catch ex As System.Exception
                         IntFunction.WriteDump(ex, True)
-                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action36Text"), ex.Message.Replace(vbCrLf, "")), String.Format(GlobalizationClass.GetResourceValue("action36Text"), ex.Message.Replace(vbCrLf, "")), "")
+                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action36Text"), ex.Message.Replace(vbCrLf, "")), String.Format(GlobalizationClass.GetResourceValue("action36Text"), ex.Message.Replace(vbCrLf, "")), "")
                         MessageBox.Show(String.Format(GlobalizationClass.GetResourceValue("message10Text"), ex.Message), GlobalizationClass.GetResourceValue("WarningText"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         sqlConnection1.Close()
                         sqlConnection1.Dispose()
@@ -486,7 +486,7 @@ Public Class RecoveryFrm
             ' collapses a doubled backslash when TEMP already ends with one.
             Dim TempFolder As String = Environment.GetEnvironmentVariable("TEMP", EnvironmentVariableTarget.Process) & "\" & New IO.FileInfo(UpdateFilename).Name.Replace(New IO.FileInfo(UpdateFilename).Extension, "") & "\"
             TempFolder = TempFolder.Replace("\\", "\")
-            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action37Text"), TempFolder), "", "")
+            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action37Text"), TempFolder), "", "")
             Try
                 ' The installer is opened as a RAR archive, and every entry is unpacked into the
                 ' temp folder.
@@ -497,16 +497,16 @@ Public Class RecoveryFrm
                 For Each rarEntry In rarFile.RARFiles
                     rarFile.UnPack(rarEntry.FileName, TempFolder)
                 Next rarEntry
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action38Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action38Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
             Catch ex As Exception
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action39Text"), Regex.Match(sValue, "\d+\.\d+").Value, ex.Message.Replace(vbCrLf, "")), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action39Text"), Regex.Match(sValue, "\d+\.\d+").Value, ex.Message.Replace(vbCrLf, "")), "", "")
                 IntFunction.WriteDump(ex, True)
                 ErrDlgFrm.ShowDialog()
             End Try
 
             Dim errPassCount As Integer = 0
             Dim filename As String = ""
-            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action40Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action40Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
             ' An IOException lets the user retry, which starts the copy again from the first file.
             ' Cancelling restores edocs.exe and opens the error dialog. Any other error ends the copy
             ' loop and moves on to cleanup.
@@ -519,10 +519,10 @@ Public Class RecoveryFrm
                         ' folder are copied, not subfolders.
                         If Not fi.Extension.IndexOf("sql") > -1 AndAlso fi.Name <> My.Application.Info.AssemblyName & ".exe" Then
                             filename = fi.Name
-                            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action41Text"), filename), "", "")
+                            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action41Text"), filename), "", "")
 
                             IO.File.Copy(fi.FullName, Vars.MyInfo.MyInstallPath & "\" & fi.Name, True)
-                            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action42Text"), filename), "", "")
+                            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action42Text"), filename), "", "")
 
                         End If
                     Next
@@ -533,7 +533,7 @@ Public Class RecoveryFrm
                     If MessageBox.Show(String.Format(GlobalizationClass.GetResourceValue("Exception2MessageText"), filename, ex.Message.Replace(vbCrLf, "")), GlobalizationClass.GetResourceValue("frmHeaderText"), MessageBoxButtons.RetryCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Retry Then
                         Continue Do
                     Else
-                        Vars.Frm2.Invoke(Vars.Frm2.UpdateTextDelegate, addimg, GlobalizationClass.GetResourceValue("action43Text"))
+                        Vars.Frm2.Invoke(Vars.Frm2.UpdateTextDelegate, recoveryNode, GlobalizationClass.GetResourceValue("action43Text"))
                         IO.File.Move(Vars.MyInfo.MyInstallPath & "\edocs.bak", Vars.MyInfo.MyInstallPath & "\edocs.exe")
                         IntFunction.WriteDump(ex, True)
                         ErrDlgFrm.ShowDialog()
@@ -541,21 +541,21 @@ Public Class RecoveryFrm
                     End If
                 Catch ex2 As Exception
                     IntFunction.WriteDump(ex2, True)
-                    Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action44Text"), ex2.Message), String.Format(GlobalizationClass.GetResourceValue("action44Text"), ex2.Message.Replace(vbCrLf, "")), "")
+                    Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action44Text"), ex2.Message), String.Format(GlobalizationClass.GetResourceValue("action44Text"), ex2.Message.Replace(vbCrLf, "")), "")
                     ErrDlgFrm.Show()
                     Exit Do
                 End Try
             Loop
-            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action45Text"), "", "")
+            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action45Text"), "", "")
 
             Try
                 ' This removes the unpacked files recursively. A failure here is logged and shown
                 ' in the tree, and the run continues.
                 Directory.Delete(TempFolder, True)
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action46Text"), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action46Text"), "", "")
             Catch exd As Exception
                 IntFunction.WriteDump(exd, True)
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action47Text"), exd.Message), String.Format(GlobalizationClass.GetResourceValue("action47Text"), exd.Message), "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action47Text"), exd.Message), String.Format(GlobalizationClass.GetResourceValue("action47Text"), exd.Message), "")
             End Try
 
         Catch ex As Exception
@@ -565,12 +565,12 @@ Public Class RecoveryFrm
             ' The run counts as successful only when no error message was added since the count
             ' taken at the click.
             If Vars.Frm2.errCount = Vars.MyInfo.GetErrMsg.Count Then
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action48Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
-                Vars.Frm2.Invoke(Vars.Frm2.UpdateTextDelegate, addimg, GlobalizationClass.GetResourceValue("withoutErrorsText"))
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action48Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.UpdateTextDelegate, recoveryNode, GlobalizationClass.GetResourceValue("withoutErrorsText"))
                 IO.File.Delete(Vars.MyInfo.MyInstallPath & "\edocs.bak")
             Else
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, addimg, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action49Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
-                Vars.Frm2.Invoke(Vars.Frm2.UpdateTextDelegate, addimg, GlobalizationClass.GetResourceValue("withErrorsText"))
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action49Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.UpdateTextDelegate, recoveryNode, GlobalizationClass.GetResourceValue("withErrorsText"))
                 IO.File.Move(Vars.MyInfo.MyInstallPath & "\edocs.bak", Vars.MyInfo.MyInstallPath & "\edocs.exe")
             End If
             SqlConnection.ClearAllPools()

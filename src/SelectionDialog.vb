@@ -8,7 +8,7 @@ Public Class SelectionDialog
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
-    Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Select_Button.Click
+    Private Sub Select_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Select_Button.Click
         If ListView1.CheckedItems.Count > 0 Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
         Else

@@ -268,12 +268,12 @@ NoActiveUsersForce:
     Private Sub NodeClickHandler(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs)
         If e.Node.Tag IsNot Nothing AndAlso e.Node.Tag <> lastOpenedTag Then
             Try
-                Dim cout As New ProcessStartInfo()
+                Dim startInfo As New ProcessStartInfo()
                 ' The tag is appended to the server URL and started through the shell, which opens
                 ' it in the default handler for http links.
-                cout.FileName = IntFunction.UpdateServerUrl & e.Node.Tag
+                startInfo.FileName = IntFunction.UpdateServerUrl & e.Node.Tag
                 lastOpenedTag = e.Node.Tag
-                System.Diagnostics.Process.Start(cout)
+                System.Diagnostics.Process.Start(startInfo)
             Catch ex As Exception
                 IntFunction.WriteDump(ex, True)
                 ' A failure hides this form and shows the error dialog instead.

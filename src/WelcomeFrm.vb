@@ -5,9 +5,9 @@ Public Class WelcomeFrm
 
     Private Sub WelcomeFrm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Проверим версию сборки
-        Dim fvLogger As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
+        Dim fileVersion As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
         Dim tempObj, arg
-        lblVersion.Text &= fvLogger.ProductVersion
+        lblVersion.Text &= fileVersion.ProductVersion
         'Проверяем права пользователя
         If My.User.IsInRole(BuiltInRole.Administrator) = False Then
             ' Without administrator rights the program ends here, before any handler is attached.
