@@ -31,10 +31,10 @@ Public Class RecoveryFrm
     ''' These Shared fields carry one run's settings from the click handler to the worker. The
     ''' controls stay disabled while a run is active.
     ''' </summary>
-    Private Shared bMode As Boolean
-    Private Shared sValue As String
+    Private Shared bWithoutBackup As Boolean
+    Private Shared sChosenVersion As String
     Private Shared sTargetBackupVersion As String
-    Private Shared iID As Integer
+    Private Shared iChosenIndex As Integer
 
     Public Delegate Function PrepareWorkLog() As String
     Private Function WorkLog() As String
@@ -242,7 +242,7 @@ Public Class RecoveryFrm
         btnStartRecovery.Enabled = True
         ComboBox1.Enabled = True
 
-        bMode = False
+        bWithoutBackup = False
         ' Removed first, so a window opened again asks the closing question once.
         RemoveHandler Me.FormClosing, AddressOf IntFunction.ClosingMethod
         AddHandler Me.FormClosing, AddressOf IntFunction.ClosingMethod
@@ -285,11 +285,11 @@ Public Class RecoveryFrm
             AddRecNode(Started, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action10Text"), "", "")
         Else
             AddRecNode(Started, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action11Text"), "", "")
-            ' Answering Yes sets bMode so the run goes on without a backup file check. Answering
-            ' No disables starting the recovery.
+            ' Answering Yes sets bWithoutBackup so the run goes on without a backup file check.
+            ' Answering No disables starting the recovery.
             If MessageBox.Show(GlobalizationClass.GetResourceValue("message9Text"), GlobalizationClass.GetResourceValue("frmHeaderText"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 AddRecNode(Started, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action12Text"), "", "")
-                bMode = True
+                bWithoutBackup = True
             Else
                 btnStartRecovery.Enabled = False
                 ComboBox1.Enabled = False
@@ -322,14 +322,14 @@ Public Class RecoveryFrm
         Timer1.Enabled = True
         ' The selection is copied into Shared fields before the thread starts, because
         ' RecoveryMaster is Shared and must not read the combo box from the worker thread.
-        sValue = ComboBox1.Text
-        iID = ComboBox1.SelectedIndex
+        sChosenVersion = ComboBox1.Text
+        iChosenIndex = ComboBox1.SelectedIndex
         ' The backup is picked by the version that follows the chosen one in the list, not by the
         ' chosen one. With items 3.1 and 3.2 and a current version of 3.3, choosing 3.1 uses
         ' before_3.2.bak. Choosing 3.2, the last item, falls back to the current version and uses
         ' before_3.3.bak.
-        If iID < (ComboBox1.Items.Count - 1) And iID > -1 Then
-            sTargetBackupVersion = ComboBox1.Items(iID + 1).ToString
+        If iChosenIndex < (ComboBox1.Items.Count - 1) And iChosenIndex > -1 Then
+            sTargetBackupVersion = ComboBox1.Items(iChosenIndex + 1).ToString
         Else
             sTargetBackupVersion = Vars.MyInfo.MySoftwareVersion
         End If
@@ -342,20 +342,20 @@ Public Class RecoveryFrm
 
     Public Shared Sub RecoveryMaster()
         Dim recoveryNode As TreeNode = New TreeNode
-        ' iID is -1 when nothing is selected. The controls disabled on click are enabled again
-        ' before returning.
-        If iID = -1 Or Not Regex.Match(sValue, "\d+\.\d+").Success Then
+        ' iChosenIndex is -1 when nothing is selected. The controls disabled on click are enabled
+        ' again before returning.
+        If iChosenIndex = -1 Or Not Regex.Match(sChosenVersion, "\d+\.\d+").Success Then
             Vars.Frm2.Invoke(Vars.Frm2.SetErrTooltipDelegate, GlobalizationClass.GetResourceValue("action19Text"))
             Vars.Frm2.Invoke(Vars.Frm2.ChangeStateDelegate, True)
             Exit Sub
         End If
-        recoveryNode = Vars.Frm2.Invoke(Vars.Frm2.SubNodeDelegate, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action20Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
-        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action21Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
-        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action22Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+        recoveryNode = Vars.Frm2.Invoke(Vars.Frm2.SubNodeDelegate, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action20Text"), Regex.Match(sChosenVersion, "\d+\.\d+").Value), "", "")
+        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action21Text"), Regex.Match(sChosenVersion, "\d+\.\d+").Value), "", "")
+        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action22Text"), Regex.Match(sChosenVersion, "\d+\.\d+").Value), "", "")
 
-        ' bMode is true only when the backup folder was missing and the user chose to continue,
-        ' and then the backup file is not checked here.
-        If bMode = True Then
+        ' bWithoutBackup is true only when the backup folder was missing and the user chose to
+        ' continue, and then the backup file is not checked here.
+        If bWithoutBackup = True Then
             Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action23Text"), "", "")
         Else
             ' For a target version of 3.3 this is MyBackupPath\before_3.3.bak.
@@ -458,7 +458,7 @@ Public Class RecoveryFrm
                         restoreCommand.ExecuteNonQuery()
                         restoreCommand.Dispose()
                         Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action34Text"), "", "")
-                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action35Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+                        Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action35Text"), Regex.Match(sChosenVersion, "\d+\.\d+").Value), "", "")
                     Catch ex As System.Exception
                         IntFunction.WriteDump(ex, True)
                         Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action36Text"), ex.Message.Replace(vbCrLf, "")), String.Format(GlobalizationClass.GetResourceValue("action36Text"), ex.Message.Replace(vbCrLf, "")), "")
@@ -480,7 +480,7 @@ Public Class RecoveryFrm
 
             End Using
 
-            Dim UpdateFilename As String = Vars.MyInfo.MyUpdateStorePath & "\installed_" & Regex.Match(sValue, "\d+\.\d+").Value & ".exe"
+            Dim UpdateFilename As String = Vars.MyInfo.MyUpdateStorePath & "\installed_" & Regex.Match(sChosenVersion, "\d+\.\d+").Value & ".exe"
 
             ' From installed_3.2.exe this builds %TEMP%\installed_3.2\. The Replace below
             ' collapses a doubled backslash when TEMP already ends with one.
@@ -497,16 +497,16 @@ Public Class RecoveryFrm
                 For Each rarEntry In rarFile.RARFiles
                     rarFile.UnPack(rarEntry.FileName, TempFolder)
                 Next rarEntry
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action38Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action38Text"), Regex.Match(sChosenVersion, "\d+\.\d+").Value), "", "")
             Catch ex As Exception
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action39Text"), Regex.Match(sValue, "\d+\.\d+").Value, ex.Message.Replace(vbCrLf, "")), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action39Text"), Regex.Match(sChosenVersion, "\d+\.\d+").Value, ex.Message.Replace(vbCrLf, "")), "", "")
                 IntFunction.WriteDump(ex, True)
                 ErrDlgFrm.ShowDialog()
             End Try
 
             Dim errPassCount As Integer = 0
             Dim filename As String = ""
-            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action40Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+            Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action40Text"), Regex.Match(sChosenVersion, "\d+\.\d+").Value), "", "")
             ' An IOException lets the user retry, which starts the copy again from the first file.
             ' Cancelling restores edocs.exe and opens the error dialog. Any other error ends the copy
             ' loop and moves on to cleanup.
@@ -565,11 +565,11 @@ Public Class RecoveryFrm
             ' The run counts as successful only when no error message was added since the count
             ' taken at the click.
             If Vars.Frm2.errCount = Vars.MyInfo.GetErrMsg.Count Then
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action48Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action48Text"), Regex.Match(sChosenVersion, "\d+\.\d+").Value), "", "")
                 Vars.Frm2.Invoke(Vars.Frm2.UpdateTextDelegate, recoveryNode, GlobalizationClass.GetResourceValue("withoutErrorsText"))
                 IO.File.Delete(Vars.MyInfo.MyInstallPath & "\edocs.bak")
             Else
-                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action49Text"), Regex.Match(sValue, "\d+\.\d+").Value), "", "")
+                Vars.Frm2.Invoke(Vars.Frm2.RecNodeDelegate, recoveryNode, Format(Now, "yyyy.MM.dd HH:mm:ss") & String.Format(GlobalizationClass.GetResourceValue("action49Text"), Regex.Match(sChosenVersion, "\d+\.\d+").Value), "", "")
                 Vars.Frm2.Invoke(Vars.Frm2.UpdateTextDelegate, recoveryNode, GlobalizationClass.GetResourceValue("withErrorsText"))
                 IO.File.Move(Vars.MyInfo.MyInstallPath & "\edocs.bak", Vars.MyInfo.MyInstallPath & "\edocs.exe")
             End If
