@@ -3,8 +3,8 @@ Public Class SelectionDialog
     Private IsLoaded As Boolean = False
 
     ''' <summary>
-    ''' ok 버튼 클릭
-    ''' 선택된 것이 있을때만 DialogResult = OK
+    ''' Select button click:
+    ''' DialogResult = OK only when something is checked
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
@@ -17,7 +17,7 @@ Public Class SelectionDialog
     End Sub
 
     ''' <summary>
-    ''' cancel 버튼 클릭
+    ''' Cancel button click
     ''' DialogResult = Cancel
     ''' </summary>
     ''' <param name="sender"></param>
@@ -27,7 +27,7 @@ Public Class SelectionDialog
     End Sub
 
     ''' <summary>
-    ''' 체크되있는 것이 하나 이상이면 버튼 활성화
+    ''' Enables the button when at least one item is checked
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
@@ -51,11 +51,11 @@ Public Class SelectionDialog
     End Sub
 
     ''' <summary>
-    ''' 설정
+    ''' Sets up the dialog
     ''' </summary>
     Public Sub New()
 
-        ' 이 호출은 디자이너에 필요합니다.
+        ' This call is required by the designer.
         InitializeComponent()
         ' This must run after InitializeComponent, which sets placeholder texts that would
         ' otherwise overwrite the localized ones.
