@@ -141,7 +141,7 @@ Public Class UpdateFrm
         InProgress = True
         Vars.IsStopped = False
         Dim msgtext As String = String.Empty
-        Dim result As New DialogResult
+        Dim result As DialogResult
         If Not IsForceMode Then
             '//работаем с MDP update
             Dim node As TreeNode = AddSubNode(Format(Now, "yyyy.MM.dd HH:mm:ss") & GlobalizationClass.GetResourceValue("action50Text"), "", "") 'проверяем наличие подключенных пользователей

@@ -54,7 +54,7 @@ Public Class WelcomeFrm
                         Me.Hide()
                         ' Keeps the text between the first and second "="; "/f=" alone gives an
                         ' empty path.
-                        UpdateFrm.IntVersionPath = arg.ToString.Split(New Char() {CChar("=")})(1)
+                        UpdateFrm.IntVersionPath = arg.ToString.Split("="c)(1)
                         UpdateFrm.IsForceMode = True
                         UpdateFrm.Show()
                     End If
