@@ -6,7 +6,7 @@ Public Class WelcomeFrm
     Private Sub WelcomeFrm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Проверим версию сборки
         Dim fileVersion As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
-        Dim tempObj, arg
+        Dim ctrl, arg
         lblVersion.Text &= fileVersion.ProductVersion
         'Проверяем права пользователя
         If My.User.IsInRole(BuiltInRole.Administrator) = False Then
@@ -18,11 +18,11 @@ Public Class WelcomeFrm
         AddHandler FormClosing, AddressOf IntFunction.ClosingMethod
         ' Only buttons placed directly on the form get these handlers; buttons inside containers
         ' would not.
-        For Each tempObj In Me.Controls
-            If TypeOf tempObj Is Button Then
-                AddHandler DirectCast(tempObj, Button).Click, AddressOf LinkClickedHandler
-                AddHandler DirectCast(tempObj, Button).MouseMove, AddressOf MouseMoveHandler
-                AddHandler DirectCast(tempObj, Button).MouseLeave, AddressOf MouseLeaveHandler
+        For Each ctrl In Me.Controls
+            If TypeOf ctrl Is Button Then
+                AddHandler DirectCast(ctrl, Button).Click, AddressOf LinkClickedHandler
+                AddHandler DirectCast(ctrl, Button).MouseMove, AddressOf MouseMoveHandler
+                AddHandler DirectCast(ctrl, Button).MouseLeave, AddressOf MouseLeaveHandler
             End If
         Next
 
