@@ -46,9 +46,8 @@ Public Class RecoveryFrm
                 ' Code page 1251 is Windows Cyrillic.
                 Using fsw As StreamWriter = New StreamWriter(file, Encoding.GetEncoding(1251))
                     Dim HeaderText As String = GlobalizationClass.GetResourceValue("LogHeaderText")
-                    Dim AppVersion As FileVersionInfo, AssemblyVersion As FileVersionInfo
+                    Dim AssemblyVersion As FileVersionInfo
                     AssemblyVersion = FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
-                    AppVersion = FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ixtatec.exe")
                     Dim InfoText As String = String.Format(GlobalizationClass.GetResourceValue("LogFileText"), My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName, AssemblyVersion.ProductVersion)
                     fsw.Write(HeaderText & vbCrLf & vbCrLf & InfoText & vbCrLf & vbCrLf)
 
